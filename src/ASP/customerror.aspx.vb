@@ -6,12 +6,7 @@ Imports Telerik.Web.UI
 Namespace ASP
     Public Class error_customerror_aspx
         Inherits Global.error_customerror
-
-        Protected WithEvents litHead As Literal
-        Protected WithEvents Image2 As WebControls.Image
-        Protected WithEvents NormalErrorMessage As HtmlGenericControl
-        Protected WithEvents CloseButton As LinkButton
-        Protected WithEvents form1 As HtmlForm
+        Implements System.Web.SessionState.IRequiresSessionState
 
         Public Sub New()
             Me.AppRelativeVirtualPath = "~/error/customerror.aspx"
@@ -270,7 +265,10 @@ Namespace ASP
             ' before the page lifecycle continues.
             MyBase.FrameworkInitialize()
             BuildControlTree(Me)
+#If Not MONO Then
+            ' Mono's System.Web has no Control.ValidateRequestMode; web.config turns validation off there.
             ValidateRequestMode = ValidateRequestMode.Disabled
+#End If
         End Sub
 
     End Class
